@@ -1,0 +1,15 @@
+-- Stand-in data (not the ERP's schema): the tables and columns that the program, JK_Bibliotekax_4 and
+-- the COM stand-ins use, made in every database before its own script.
+CREATE TABLE CDN.Bazy(Baz_BazID INTEGER PRIMARY KEY, Baz_Nazwa TEXT, Baz_NazwaBazy TEXT);
+CREATE TABLE CDN.BnkRachunki(BRa_BRaID INTEGER PRIMARY KEY, BRa_Symbol TEXT);
+CREATE TABLE CDN.BnkRaporty(BRp_BRpID INTEGER PRIMARY KEY, BRp_BRaID INTEGER, BRp_DataDok TEXT, BRp_DataZam TEXT, BRp_Zamkniety INTEGER);
+CREATE TABLE CDN.BnkZapisy(BZp_BZpID INTEGER PRIMARY KEY, BZp_BRaID INTEGER, BZp_BRpID INTEGER, BZp_DDfID INTEGER, BZp_Rejestr TEXT, BZp_Nr INTEGER,
+  BZp_Numer TEXT, BZp_DataDok TEXT, BZp_Kwota REAL, BZp_Kierunek INTEGER, BZp_NumerObcy TEXT, BZp_PodID INTEGER, BZp_KatID INTEGER);
+CREATE TABLE CDN.BnkZdarzenia(BZd_BZdID INTEGER PRIMARY KEY, BZd_DokumentTyp INTEGER, BZd_DokumentID INTEGER, BZd_Kwota REAL);
+CREATE TABLE CDN.BnkRozliczenia(BRo_BRoID INTEGER PRIMARY KEY, BRo_BZpID INTEGER, BRo_BZdID INTEGER, BRo_Typ INTEGER, BRo_Kwota REAL);
+CREATE TABLE CDN.DokDefinicje(DDf_DDfID INTEGER PRIMARY KEY, DDf_Symbol TEXT);
+CREATE TABLE CDN.Kategorie(Kat_KatID INTEGER PRIMARY KEY, Kat_Kod TEXT, Kat_Opis TEXT);
+CREATE TABLE CDN.Kontrahenci(Knt_KntID INTEGER PRIMARY KEY, Knt_Kod TEXT UNIQUE, Knt_Nazwa1 TEXT, Knt_Nazwa2 TEXT, Knt_Nazwa3 TEXT, Knt_Nip TEXT,
+  Knt_Finalny INTEGER, Knt_Ulica TEXT, Knt_KodPocztowy TEXT, Knt_Miasto TEXT, Knt_Poczta TEXT);
+CREATE TABLE CDN.VatNag(VaN_VaNID INTEGER PRIMARY KEY, VaN_PodID INTEGER, VaN_IdentKsieg TEXT);
+CREATE TABLE CDN.DokAtrybuty(DAt_DAtID INTEGER PRIMARY KEY, DAt_VaNID INTEGER, DAt_WartoscTxt TEXT);
