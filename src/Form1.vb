@@ -244,8 +244,8 @@ Public Class Form1
 
 
                 Dim _tabelaDMRWiersz As DataRow = _DataTable.Rows.Item(tabelaDMRWiersz)
-                dodajopis("(" & (tabelaDMRWiersz - 2) & " z " & (_DataTable.Rows.Count - 3) & ") Generuję zapisy KB dla ID: " & _tabelaDMRWiersz(2))
-                TSL_Status.Text = "(" & (tabelaDMRWiersz - 2) & " z " & (_DataTable.Rows.Count - 3) & ") Generuję zapisy KB dla ID: " & _tabelaDMRWiersz(2)
+                dodajopis("(" & (tabelaDMRWiersz - 2) & " z " & (_DataTable.Rows.Count - 5) & ") Generuję zapisy KB dla ID: " & _tabelaDMRWiersz(2))
+                TSL_Status.Text = "(" & (tabelaDMRWiersz - 2) & " z " & (_DataTable.Rows.Count - 5) & ") Generuję zapisy KB dla ID: " & _tabelaDMRWiersz(2)
 
                 My.Application.DoEvents()
                 Dim AkronimKnt As String = "DoRozliczenia BlueMedia"

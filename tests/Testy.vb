@@ -117,6 +117,7 @@ Public Class Testy
                      Wiersze("BZp_Numer, BZp_Kwota, BZp_Kierunek, BZp_NumerObcy, BZp_PodID, BZp_BRpID", "CDN.BnkZapisy"))
         Assert.Equal({"1|1|123.45"}, Wiersze("BRo_BZpID, BRo_BZdID, BRo_Kwota", "CDN.BnkRozliczenia"))
         Assert.Contains("Rozliczono dokumenty: KP/1/BM z FS/1/2026", Linie)
+        Assert.Contains("(2 z 2) Generuję zapisy KB dla ID: P2", Linie)
         Assert.Contains("Pozycja [P2] z wartoscia 0.00, pozycja zostanie pominieta!", Linie)
         Assert.False(Okno.Button_Zapisz.Enabled)
     End Sub
