@@ -18,12 +18,9 @@ Public Module Module_Form_Status
     ''' <summary>
     ''' Adds the message as a line of the status window, which opens at the first message. A leading
     ''' "#" and a letter give the line's colour (C red, N blue, P orange, S green) and are not shown.
-    ''' Wyczysc empties the window first, Tytul (when given) is its title, Ukryj hides it.
     ''' </summary>
     Public Sub Form_Status_Dodaj_Opis(ByVal Opis As String, ByVal Wyczysc As Boolean, ByVal Tytul As String, ByVal Pogrubiony As Boolean, ByVal Ukryj As Boolean)
         If Form_Status_Okno Is Nothing OrElse Form_Status_Okno.IsDisposed Then Form_Status_Okno = New JK_Form_Status
-        If Wyczysc Then Form_Status_Okno.ListView_Opis.Items.Clear()
-        If Tytul <> "" Then Form_Status_Okno.Text = Tytul
         Dim Kolor = Color.Black
         If Opis.StartsWith("#") AndAlso Opis.Length > 1 Then
             Kolory.TryGetValue(Opis.Substring(1, 1), Kolor)
@@ -31,8 +28,7 @@ Public Module Module_Form_Status
         End If
         Dim Linia = Form_Status_Okno.ListView_Opis.Items.Add(Opis)
         Linia.ForeColor = Kolor
-        If Pogrubiony Then Linia.Font = New Font(Form_Status_Okno.ListView_Opis.Font, FontStyle.Bold)
-        Form_Status_Okno.Visible = Not Ukryj
+        Form_Status_Okno.Show()
         Linia.EnsureVisible()
         Form_Status_Okno.Refresh()
     End Sub

@@ -15,21 +15,15 @@ Public Module Module_JK_Tabele
     End Function
 
     ''' <summary>
-    ''' Runs SELECT Kolumny FROM Tabela, with WHERE and ORDER BY when given. An error is shown in a
-    ''' message when Pokaz_Blad is True (the table is then empty), else it is thrown. Limit_Czasu above
-    ''' 0 sets the command's timeout in seconds.
+    ''' Runs SELECT Kolumny FROM Tabela, with WHERE and ORDER BY when given, on
+    ''' Tabela_WykonajPolecenie_Baza_Command.
     ''' </summary>
     Public Function Tabela_Select(ByVal Kolumny As String, ByVal Tabela As String, ByVal Warunek As String, ByVal Sortowanie As String, ByVal Pokaz_Blad As Boolean, ByVal Limit_Czasu As Integer) As DataTable
         Dim Wynik As New DataTable
         Tabela_WykonajPolecenie_Baza_Command.CommandText = "SELECT " & Kolumny & " FROM " & Tabela & IIf(Warunek <> "", " WHERE " & Warunek, "") & IIf(Sortowanie <> "", " ORDER BY " & Sortowanie, "")
-        If Limit_Czasu > 0 Then Tabela_WykonajPolecenie_Baza_Command.CommandTimeout = Limit_Czasu
-        Try
-            Using Adapter As New SqlClient.SqlDataAdapter(Tabela_WykonajPolecenie_Baza_Command)
-                Adapter.Fill(Wynik)
-            End Using
-        Catch ex As Exception When Pokaz_Blad
-            JK_Komunikat(_Tlo.Error_, _Ikona.Error_, "Błąd", ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
-        End Try
+        Using Adapter As New SqlClient.SqlDataAdapter(Tabela_WykonajPolecenie_Baza_Command)
+            Adapter.Fill(Wynik)
+        End Using
         Return Wynik
     End Function
 

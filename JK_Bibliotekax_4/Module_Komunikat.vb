@@ -16,7 +16,7 @@ Public Module Module_Komunikat
     ''' A message window with the title, text and icon, on the background given, and up to three
     ''' buttons: each has a text (empty: its icon's name) and an icon (Brak: no button); the first two
     ''' return Wynik1 and Wynik2, the third Cancel. Modal shows it as a dialog and returns the button's
-    ''' result, else it returns None at once; Sekundy above 0 closes it after that time.
+    ''' result, else it returns None at once.
     ''' </summary>
     Public Function JK_Komunikat(ByVal Tlo As _Tlo, ByVal Ikona As _Ikona, ByVal Tytul As String, ByVal Tekst As String,
                                  ByVal Przycisk1 As String, ByVal Przycisk1_Ikona As _Button_Ikona, ByVal Przycisk2 As String, ByVal Przycisk2_Ikona As _Button_Ikona,
@@ -31,10 +31,6 @@ Public Module Module_Komunikat
             If Przycisk.Item2 <> _Button_Ikona.Brak Then Przyciski.Controls.Add(New Button With {.Text = IIf(Przycisk.Item1 = "", Przycisk.Item2.ToString, Przycisk.Item1), .DialogResult = Przycisk.Item3})
         Next
         Okno.Controls.Add(Przyciski)
-        If Sekundy > 0 Then
-            Dim Zegar As New Timer With {.Interval = Sekundy * 1000, .Enabled = True}
-            AddHandler Zegar.Tick, Sub() Okno.Close()
-        End If
         If Modalny Then Return Okno.ShowDialog(Wlasciciel)
         Okno.Show(Wlasciciel)
         Return DialogResult.None
