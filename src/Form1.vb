@@ -199,7 +199,7 @@ Public Class Form1
                 ' In demo mode only the first 25 sheet rows are read. After the 5 non-payment rows
                 ' that leaves at most 20 payments, the number the demo message gives.
                 Dim tempcsvFileTable_Do_Hurtowni As String = "SELECT " & IIf(_Czy_Wersja_Demo, " TOP  25 ", "") & " * FROM [raport transakcyjny$]"
-                Dim datasource_conn_Do_Hurtowni As New OleDb.OleDbConnection(connstring_excel)
+                Using datasource_conn_Do_Hurtowni As New OleDb.OleDbConnection(connstring_excel)
                 datasource_conn_Do_Hurtowni.Open()
                 Dim command_excel_Do_Hurtowni As OleDb.OleDbCommand = New OleDb.OleDbCommand(tempcsvFileTable_Do_Hurtowni, datasource_conn_Do_Hurtowni)
                 Dim da_SELECT_By_Joiner As OleDb.OleDbDataAdapter = New OleDb.OleDbDataAdapter(command_excel_Do_Hurtowni)
@@ -210,6 +210,7 @@ Public Class Form1
                 command_excel_Do_Hurtowni.Dispose()
                 datasource_conn_Do_Hurtowni.Close()
                 datasource_conn_Do_Hurtowni.Dispose()
+                End Using
 
                 ' 3 header rows and 2 footer rows are not payments.
                 Button_Zapisz.Text = "Rozpocznij import (pozycji: " & _DataTable.Rows.Count - 5 & ")"
@@ -254,9 +255,10 @@ Public Class Form1
                     ' A new session for each row keeps one row's objects out of the next row's
                     ' Save.
                     JK_OPT_Sesja = JK_OPT_Login.CreateSession
+                    Dim Rachunek As OP_KASBOLib.RachunekClass = Nothing
                     Try
 
-                        Dim Rachunek As OP_KASBOLib.RachunekClass = JK_OPT_Sesja.CreateObject("CDN.Rachunki").Item(" BRa_Symbol = '" & ComboBox_Rejestry.Text.Trim & "' ")
+                        Rachunek = JK_OPT_Sesja.CreateObject("CDN.Rachunki").Item(" BRa_Symbol = '" & ComboBox_Rejestry.Text.Trim & "' ")
 
 
                         ' Takes one unclosed report of the chosen account whose date range covers
@@ -374,7 +376,7 @@ Public Class Form1
                             dodajopis("#CBłąd - brak otwartego raportu na dzień zapisu: " & _tabelaDMRWiersz(0))
                         End If
 
-                    Catch ex As Exception
+                    Catch ex As Exception When Rachunek Is Nothing
                         dodajopis("#CBłąd - brak rejestru kasowego: " & ComboBox_Rejestry.Text)
                     End Try
 
