@@ -67,8 +67,7 @@ Public Class Form1
     ''' !NIEOKREŚLONY! contractor is used instead.
     ''' </summary>
     Function Dodaj_KNT(ByVal pom_tab_TraNag_row As DataRow) As Kontrahent
-        Dim rKontrahent_KNT As New Kontrahent
-        rKontrahent_KNT = Nothing
+        Dim rKontrahent_KNT As Kontrahent = Nothing
         If Rejestr_Odczytaj("Używaj tylko kontrahenta !NIEOKREŚLONY! <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK" Then
             Form_Status_Dodaj_Opis("#PUżyję kontrahenta: !NIEOKREŚLONY!", False, "", False, False)
             rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT, pom_tab_TraNag_row)
@@ -76,7 +75,6 @@ Public Class Form1
             sesja_KNT = JK_OPT_Login.CreateSession
 
             Try
-                sesja_KNT = JK_OPT_Login.CreateSession
                 Podmioty = sesja_KNT.CreateObject("CDN.Kontrahenci")
 
                 rKontrahent_KNT = Podmioty.addNew
@@ -86,7 +84,7 @@ Public Class Form1
                 rKontrahent_KNT.Nazwa1 = Mid((pom_tab_TraNag_row(6) & "").ToString, 1, 50)
                 rKontrahent_KNT.Nazwa2 = Mid((pom_tab_TraNag_row(6) & "").ToString, 51, 50)
                 rKontrahent_KNT.Nazwa3 = Mid((pom_tab_TraNag_row(6) & "").ToString, 101, 50)
-                rKontrahent_KNT.Adres.Ulica = (pom_tab_TraNag_row(10) & "").ToString & ""
+                rKontrahent_KNT.Adres.Ulica = (pom_tab_TraNag_row(10) & "").ToString
                 rKontrahent_KNT.Adres.KodPocztowyZKreska = (pom_tab_TraNag_row(8) & "").ToString
                 rKontrahent_KNT.Adres.Miasto = (pom_tab_TraNag_row(9) & "").ToString
                 rKontrahent_KNT.Adres.Poczta = (pom_tab_TraNag_row(9) & "").ToString
@@ -118,7 +116,7 @@ Public Class Form1
         rKontrahent_KNT.Nazwa2 = Mid((pom_tab_TraNag_row(6) & "").ToString, 51, 50)
         rKontrahent_KNT.Nazwa3 = Mid((pom_tab_TraNag_row(6) & "").ToString, 101, 50)
 
-        rKontrahent_KNT.Adres.Ulica = (pom_tab_TraNag_row(10) & "").ToString & ""
+        rKontrahent_KNT.Adres.Ulica = (pom_tab_TraNag_row(10) & "").ToString
         rKontrahent_KNT.Adres.KodPocztowyZKreska = (pom_tab_TraNag_row(8) & "").ToString
         rKontrahent_KNT.Adres.Miasto = (pom_tab_TraNag_row(9) & "").ToString
         rKontrahent_KNT.Adres.Poczta = (pom_tab_TraNag_row(9) & "").ToString
