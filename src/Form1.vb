@@ -196,18 +196,18 @@ Public Class Form1
                 Dim connstring_excel As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & OpenFileDialog1.FileName & ";Extended Properties=""Excel 12.0;HDR=No;IMEX=1"""
                 ' In demo mode only the first 25 sheet rows are read. After the 5 non-payment rows
                 ' that leaves at most 20 payments, the number the demo message gives.
-                Dim tempcsvFileTable_Do_Hurtowni As String = "SELECT " & IIf(_Czy_Wersja_Demo, " TOP  25 ", "") & " * FROM [raport transakcyjny$]"
-                Using datasource_conn_Do_Hurtowni As New OleDb.OleDbConnection(connstring_excel)
-                datasource_conn_Do_Hurtowni.Open()
-                Dim command_excel_Do_Hurtowni As OleDb.OleDbCommand = New OleDb.OleDbCommand(tempcsvFileTable_Do_Hurtowni, datasource_conn_Do_Hurtowni)
-                Dim da_SELECT_By_Joiner As OleDb.OleDbDataAdapter = New OleDb.OleDbDataAdapter(command_excel_Do_Hurtowni)
+                Dim zapytanie_excel As String = "SELECT " & IIf(_Czy_Wersja_Demo, " TOP  25 ", "") & " * FROM [raport transakcyjny$]"
+                Using conn_excel As New OleDb.OleDbConnection(connstring_excel)
+                    conn_excel.Open()
+                    Dim command_excel As OleDb.OleDbCommand = New OleDb.OleDbCommand(zapytanie_excel, conn_excel)
+                    Dim da_excel As OleDb.OleDbDataAdapter = New OleDb.OleDbDataAdapter(command_excel)
 
-                da_SELECT_By_Joiner.Fill(_DataTable)
+                    da_excel.Fill(_DataTable)
 
-                da_SELECT_By_Joiner.Dispose()
-                command_excel_Do_Hurtowni.Dispose()
-                datasource_conn_Do_Hurtowni.Close()
-                datasource_conn_Do_Hurtowni.Dispose()
+                    da_excel.Dispose()
+                    command_excel.Dispose()
+                    conn_excel.Close()
+                    conn_excel.Dispose()
                 End Using
 
                 ' 3 header rows and 2 footer rows are not payments.
