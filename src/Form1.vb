@@ -239,12 +239,12 @@ Public Class Form1
             ' The sheet is read with HDR=No, so headers are data rows. Rows 0 to 2 and the last
             ' two rows are skipped. With 10 rows read, rows 3 to 7 are imported, which is 5
             ' payments and matches Count - 5.
-            For tabelaDMRWiersz As Integer = 3 To _DataTable.Rows.Count - 3
+            For nrWiersza As Integer = 3 To _DataTable.Rows.Count - 3
 
 
-                Dim _tabelaDMRWiersz As DataRow = _DataTable.Rows.Item(tabelaDMRWiersz)
-                dodajopis("(" & (tabelaDMRWiersz - 2) & " z " & (_DataTable.Rows.Count - 5) & ") Generuję zapisy KB dla ID: " & _tabelaDMRWiersz(2))
-                TSL_Status.Text = "(" & (tabelaDMRWiersz - 2) & " z " & (_DataTable.Rows.Count - 5) & ") Generuję zapisy KB dla ID: " & _tabelaDMRWiersz(2)
+                Dim wiersz As DataRow = _DataTable.Rows.Item(nrWiersza)
+                dodajopis("(" & (nrWiersza - 2) & " z " & (_DataTable.Rows.Count - 5) & ") Generuję zapisy KB dla ID: " & wiersz(2))
+                TSL_Status.Text = "(" & (nrWiersza - 2) & " z " & (_DataTable.Rows.Count - 5) & ") Generuję zapisy KB dla ID: " & wiersz(2)
 
                 My.Application.DoEvents()
                 Dim AkronimKnt As String = "DoRozliczenia BlueMedia"
@@ -262,7 +262,7 @@ Public Class Form1
                         ' Takes one unclosed report of the chosen account whose date range covers
                         ' the payment date. A report with no closing date counts as open for any
                         ' later date. Without such a report the row posts nothing.
-                        Dim dtRaporty As DataTable = Tabela_Select(" top (1) * ", "cdn.BnkRaporty", "BRp_BRaID = " & Rachunek.ID & " and BRp_DataDok <= '" & (_tabelaDMRWiersz(0) & "").ToString.Replace("'", "''") & "' and isnull(BRp_DataZam,'2030-12-31') >= '" & (_tabelaDMRWiersz(0) & "").ToString.Replace("'", "''") & "' and BRp_Zamkniety = 0 ", "", False, 0)
+                        Dim dtRaporty As DataTable = Tabela_Select(" top (1) * ", "cdn.BnkRaporty", "BRp_BRaID = " & Rachunek.ID & " and BRp_DataDok <= '" & (wiersz(0) & "").ToString.Replace("'", "''") & "' and isnull(BRp_DataZam,'2030-12-31') >= '" & (wiersz(0) & "").ToString.Replace("'", "''") & "' and BRp_Zamkniety = 0 ", "", False, 0)
                         If dtRaporty.Rows.Count > 0 Then
                             Dim ZapisKB As OP_KASBOLib.ZapisKBClass
                             ZapisKB = JK_OPT_Sesja.CreateObject("CDN.ZapisyKB").AddNew
@@ -278,21 +278,21 @@ Public Class Form1
                             nr.DefinicjaDokumentu = pom_Def_DOK
                             ''REJESTR
                             nr.Rejestr = Rachunek.Symbol
-                            ZapisKB.DataDok = _tabelaDMRWiersz(0)
+                            ZapisKB.DataDok = wiersz(0)
                             ' CDbl follows the current culture. The dot in the sheet's amount is
                             ' swapped for a comma, which assumes a comma decimal separator.
-                            ZapisKB.Kwota = CDbl(_tabelaDMRWiersz(4).ToString.Replace(".", ","))
+                            ZapisKB.Kwota = CDbl(wiersz(4).ToString.Replace(".", ","))
                             ZapisKB.Kierunek = 1
 
                             Dim Kategoria As CDNHeal.Kategoria = JK_OPT_Sesja.CreateObject("CDN.Kategorie").Item("Kat_Opis like '" & search & "%'")
                             ' The foreign number is category code, a dash, then the payment ID
                             ' (for example "BM-123"). The invoice lookup below searches attribute
                             ' text in the same format, so both must change together.
-                            ZapisKB.NumerObcy = Kategoria.Kod & "-" & _tabelaDMRWiersz(2)
+                            ZapisKB.NumerObcy = Kategoria.Kod & "-" & wiersz(2)
 
                             ' Only the first matching invoice is used for the contractor and the
                             ' settlement.
-                            Dim dtFaktury As DataTable = Tabela_Select("VaN_VaNID, VaN_PodID, VaN_IdentKsieg", "CDN.DokAtrybuty INNER JOIN CDN.VatNag ON CDN.DokAtrybuty.DAt_VaNID = CDN.VatNag.VaN_VaNID", "DAt_WartoscTxt = '" & Kategoria.Kod.Replace("'", "''") & "-" & (_tabelaDMRWiersz(2) & "").ToString.Replace("'", "''") & "'", "", False, 0)
+                            Dim dtFaktury As DataTable = Tabela_Select("VaN_VaNID, VaN_PodID, VaN_IdentKsieg", "CDN.DokAtrybuty INNER JOIN CDN.VatNag ON CDN.DokAtrybuty.DAt_VaNID = CDN.VatNag.VaN_VaNID", "DAt_WartoscTxt = '" & Kategoria.Kod.Replace("'", "''") & "-" & (wiersz(2) & "").ToString.Replace("'", "''") & "'", "", False, 0)
                             Dim Kontrahent As CDNHeal.KontrahentClass
                             If dtFaktury.Rows.Count > 0 Then
 
@@ -319,7 +319,7 @@ Public Class Form1
 
                             ' The fee text in column 6 is compared numerically with 0. A zero fee
                             ' posts no disbursement, but the receipt above is already saved.
-                            If _tabelaDMRWiersz(6).ToString.Replace(".", ",") <> 0 Then
+                            If wiersz(6).ToString.Replace(".", ",") <> 0 Then
 
                                 Dim ZapisKB2 As OP_KASBOLib.ZapisKBClass
                                 ZapisKB2 = JK_OPT_Sesja.CreateObject("CDN.ZapisyKB").AddNew
@@ -334,8 +334,8 @@ Public Class Form1
                                 nr2.Rejestr = Rachunek2.Symbol
                                 Dim RaportKB2 As OP_KASBOLib.RaportKBClass = JK_OPT_Sesja.CreateObject("CDN.RaportyKB").Item(" BRp_BrpID = " & dtRaporty.Rows(0).Item("BRp_BRpID") & " ")
                                 ZapisKB2.RaportKB = RaportKB2
-                                ZapisKB2.DataDok = _tabelaDMRWiersz(0)
-                                ZapisKB2.Kwota = CDbl(_tabelaDMRWiersz(6).ToString.Replace(".", ","))
+                                ZapisKB2.DataDok = wiersz(0)
+                                ZapisKB2.Kwota = CDbl(wiersz(6).ToString.Replace(".", ","))
                                 ' The fee is an outgoing KW entry (-1) in the same account and
                                 ' report as the incoming KP receipt (1). It uses the same category
                                 ' and foreign number.
@@ -344,13 +344,13 @@ Public Class Form1
                                 ZapisKB2.Podmiot = KontrahentTmp
                                 Dim Kategoria2 As CDNHeal.Kategoria = JK_OPT_Sesja.CreateObject("CDN.Kategorie").Item("Kat_Opis like '" & search & "%'")
                                 ZapisKB2.Kategoria = Kategoria2
-                                ZapisKB2.NumerObcy = Kategoria2.Kod & "-" & _tabelaDMRWiersz(2)
+                                ZapisKB2.NumerObcy = Kategoria2.Kod & "-" & wiersz(2)
 
                                 JK_OPT_Sesja.Save()
                                 dodajopis("#SZapisano dokument: " & ZapisKB2.Name & " kwota:" & ZapisKB2.Kwota)
 
                             Else
-                                dodajopis("#PPozycja [" & _tabelaDMRWiersz(2).ToString.Trim & "] z wartoscia 0.00, pozycja zostanie pominieta!")
+                                dodajopis("#PPozycja [" & wiersz(2).ToString.Trim & "] z wartoscia 0.00, pozycja zostanie pominieta!")
                             End If
 
 
@@ -371,7 +371,7 @@ Public Class Form1
                                 End Try
                             End If
                         Else
-                            dodajopis("#CBłąd - brak otwartego raportu na dzień zapisu: " & _tabelaDMRWiersz(0))
+                            dodajopis("#CBłąd - brak otwartego raportu na dzień zapisu: " & wiersz(0))
                         End If
 
                     Catch ex As Exception When Rachunek Is Nothing
