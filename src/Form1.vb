@@ -247,7 +247,7 @@ Public Class Form1
                 TSL_Status.Text = "(" & (nrWiersza - 2) & " z " & (_DataTable.Rows.Count - 5) & ") Generuję zapisy KB dla ID: " & wiersz(2)
 
                 My.Application.DoEvents()
-                Dim AkronimKnt As String = "DoRozliczenia BlueMedia"
+                Dim NazwaKnt As String = "DoRozliczenia BlueMedia"
                 Try
 
                     ' A new session for each row keeps one row's objects out of the next row's
@@ -299,15 +299,15 @@ Public Class Form1
 
                                 ' When the invoice's VaN_PodID is 1, or no invoice matches, the
                                 ' receipt goes to the contractor whose Knt_Nazwa1 equals
-                                ' AkronimKnt.
+                                ' NazwaKnt.
                                 If dtFaktury.Rows(0).Item("VaN_PodID") = 1 Then
-                                    Kontrahent = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nazwa1 ='" & AkronimKnt & "'")
+                                    Kontrahent = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nazwa1 ='" & NazwaKnt & "'")
                                 Else
                                     Kontrahent = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_KntID = " & dtFaktury.Rows(0).Item("VaN_PodID"))
                                 End If
                             Else
 
-                                Kontrahent = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nazwa1 ='" & AkronimKnt & "'")
+                                Kontrahent = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nazwa1 ='" & NazwaKnt & "'")
                             End If
                             ' The contractor and category are set before Save, so the receipt is
                             ' stored with them.
@@ -378,7 +378,7 @@ Public Class Form1
                         dodajopis("#CBłąd - brak rejestru kasowego: " & ComboBox_Rejestry.Text)
                     End Try
 
-                    AkronimKnt = ""
+                    NazwaKnt = ""
                 Catch ex As Exception
                     ' The inner exception's message is added when there is one.
                     If Not IsNothing(ex.InnerException) Then
