@@ -68,7 +68,7 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Public Sub J1_Start_laczy_z_baza_firmy()
+    Public Sub Start_laczy_z_baza_firmy()
         Assert.True(Okno.Tag)
         Assert.Equal(ConnectionState.Open, Connection_Baza.State)
         Assert.Equal("FIRMA_A", Connection_Baza.Database)
@@ -76,7 +76,7 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Public Sub J1_Zla_baza_poprawiona_w_oknie_parametrow()
+    Public Sub Zla_baza_poprawiona_w_oknie_parametrow()
         Rejestr_Zapisz("Baza", "BRAK", False)
         Zmien_W_Oknie_Parametrow("Baza", "FIRMA_A")
         Using Drugie As New Form1
@@ -86,7 +86,7 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Public Sub J2_Wczytanie_firm_rejestrow_i_znacznika()
+    Public Sub Wczytanie_firm_rejestrow_i_znacznika()
         Assert.True(Okno.demo)
         Assert.Equal({"Firma A;FIRMA_A", "Firma B;FIRMA_B"}, Okno.ComboBox_Bazy_Wielofirmowosc.Items.Cast(Of String))
         Assert.Equal("Firma A;FIRMA_A", Okno.ComboBox_Bazy_Wielofirmowosc.Text)
@@ -96,7 +96,7 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Public Sub J3_Zmiana_firmy_tylko_z_licencja()
+    Public Sub Zmiana_firmy_tylko_z_licencja()
         Okno.ComboBox_Bazy_Wielofirmowosc.SelectedIndex = 1
         Assert.Equal("FIRMA_A", Connection_Baza.Database)
         _Licencja_WersjaNr = 2
@@ -111,7 +111,7 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Public Sub J5_Import_wplat()
+    Public Sub Import_wplat()
         Importuj("Płatności internetowe", {"2026-12-05", "", "P1", "", "123.45", "", "1.20"}, {"2026-12-06", "", "P2", "", "50.00", "", "0.00"})
         Assert.Equal({"KP/1/BM|123.45|1|BM-P1|3|2", "KW/1/BM|1.2|-1|BM-P1|4|2", "KP/2/BM|50|1|BM-P2|2|2"},
                      Wiersze("BZp_Numer, BZp_Kwota, BZp_Kierunek, BZp_NumerObcy, BZp_PodID, BZp_BRpID", "CDN.BnkZapisy"))
@@ -123,7 +123,7 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Public Sub J5_Import_bez_kategorii_i_bez_otwartego_raportu()
+    Public Sub Import_bez_kategorii_i_bez_otwartego_raportu()
         Dim Przed = Wiersze("count(*)", "CDN.BnkZapisy")
         Importuj("Nieznana", {"2026-12-05", "", "P3", "", "10.00", "", "0.00"})
         Assert.Contains("Nie rozpoznałem kategorii! Przerywam import!", Linie)
@@ -133,7 +133,7 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Public Sub J6_Dodaj_KNT_dodaje_albo_uzywa_nieokreslonego()
+    Public Sub Dodaj_KNT_dodaje_albo_uzywa_nieokreslonego()
         Dim Tabela As New DataTable
         For i = 0 To 10
             Tabela.Columns.Add("F" & i)
@@ -157,7 +157,7 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Public Sub J7_Parametr_zapisany_w_rejestrze()
+    Public Sub Parametr_zapisany_w_rejestrze()
         Zmien_W_Oknie_Parametrow(Moduly, "KB;KP;KH")
         Okno._Form_Opcje.PerformClick()
         Assert.Equal("KB;KP;KH", Rejestr_Odczytaj(Moduly, False))
